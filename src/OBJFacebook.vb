@@ -14,10 +14,10 @@ Public Class OBJFacebook
 
     ''' <summary>
     ''' These strings are written into the saved JSON under "type" and compared verbatim by the
-    ''' Is...Type functions. Changing a value stops existing files from matching their type.
+    ''' Is...Type functions. Each type has its own value.
     ''' </summary>
-    Public Const FacebookLikeButtonType As String = "recommendbutton"
-    Public Const FacebookRecommendButtonType As String = "likebutton"
+    Public Const FacebookLikeButtonType As String = "likebutton"
+    Public Const FacebookRecommendButtonType As String = "recommendbutton"
     Public Const FacebookLikeBoxType As String = "likebox"
     Public Const FacebookCommentBoxType As String = "commentbox"
 
@@ -487,7 +487,7 @@ Public Class OBJFacebook
     Public Overrides Sub CopyFrom(obj As CLMManageObject)
         Dim sob As OBJFacebook
         sob = obj
-        m_content = sob.m_content
+        m_content = JsonMapper.ToObject(JsonMapper.ToJson(sob.m_content))
         UpdateBmp()
     End Sub
     Function ExportDrawToFile(backtrans As Boolean, action As String) As String
