@@ -52,10 +52,11 @@ Namespace KernelManageObject
     ''' </summary>
     Public Class CLMTabOptions : Inherits UserControl
 
-        Public m_label As New Label With {.AutoSize = True}
+        Public m_label As New Label With {.Dock = DockStyle.Fill}
 
         Sub New()
             Controls.Add(m_label)
+            Dock = DockStyle.Fill
             Visible = False
         End Sub
 

@@ -1,7 +1,3 @@
-Imports System.ComponentModel
-Imports System.IO
-Imports LMHypKernelWrp10
-
 ''' <summary>
 ''' Each test joins the element as the host does: the stand-ins are created and Init is called.
 ''' </summary>
