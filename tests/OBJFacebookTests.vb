@@ -4,6 +4,7 @@
 Public Class OBJFacebookTests
 
     Private m_dir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+    Private m_file As String = Path.Combine(m_dir, "out.txt")
 
     Private Function NewElement(Optional lang As String = "en-US", Optional pagelang As String = "en", Optional jqm As Boolean = False) As OBJFacebook
         Directory.CreateDirectory(m_dir)
@@ -20,9 +21,8 @@ Public Class OBJFacebookTests
     ''' Runs an export or a save into a new file and gives back the text written.
     ''' </summary>
     Private Function Written(export As Action(Of KernFileIO.KernFileIO)) As String
-        Dim file As String = Path.Combine(m_dir, "out.txt")
-        export(New KernFileIO.KernFileIO(file, True))
-        Return System.IO.File.ReadAllText(file)
+        export(New KernFileIO.KernFileIO(m_file, True))
+        Return File.ReadAllText(m_file)
     End Function
 
     Private Function Markup(obj As OBJFacebook) As String
@@ -111,7 +111,7 @@ Public Class OBJFacebookTests
 
         Dim reopened As OBJFacebook = NewElement()
         reopened.ChangeTypeToCommentBox()
-        Assert.True(reopened.Load(New KernFileIO.KernFileIO(Path.Combine(m_dir, "out.txt"))))
+        Assert.True(reopened.Load(New KernFileIO.KernFileIO(m_file)))
         Assert.True(reopened.IsLikeButtonType())
         Assert.Equal("button", reopened.m_content("likebuttontype").ToString)
         Assert.Equal(120, reopened.m_objectwrp.w)
@@ -122,7 +122,7 @@ Public Class OBJFacebookTests
         Dim obj As OBJFacebook = NewElement()
         obj.ChangeTypeToCommentBox()
         Written(Sub(f) f.WriteString("not json {"))
-        Assert.False(obj.Load(New KernFileIO.KernFileIO(Path.Combine(m_dir, "out.txt"))))
+        Assert.False(obj.Load(New KernFileIO.KernFileIO(m_file)))
         Assert.True(obj.IsCommentBoxType())
     End Sub
 
