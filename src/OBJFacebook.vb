@@ -238,7 +238,9 @@ Public Class OBJFacebook
 
         ' A translucent white wash (alpha 150) goes under the preview so it reads against any page
         ' background.
-        graf.FillRectangle(New SolidBrush(Color.FromArgb(150, Color.White)), xi, yi, wi, hi)
+        Using wash As New SolidBrush(Color.FromArgb(150, Color.White))
+            graf.FillRectangle(wash, xi, yi, wi, hi)
+        End Using
 
         ' Buttons are drawn at the bitmap's natural size. Only the comment box is stretched to the
         ' frame.
@@ -532,6 +534,9 @@ Public Class OBJFacebook
                 g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
             End If
             bm.Save(strName, Imaging.ImageFormat.Png)
+            br.Dispose()
+            g.Dispose()
+            bm.Dispose()
         End If
         path = strName
         Return path
@@ -644,7 +649,7 @@ Public Class OBJFacebook
 
         transColor = CInt(ambience * 255)
         backtrans = False
-        If (ambience < 255) Then
+        If (transColor < 255) Then
             backtrans = True
         End If
 
