@@ -679,7 +679,7 @@ Public Class OBJFacebook
         Return False
     End Function
 
-    Function ChangeTypeToRocommendButton() As Boolean
+    Function ChangeTypeToRecommendButton() As Boolean
         m_content("type") = FacebookRecommendButtonType
     End Function
     Function ChangeTypeToLikeButton() As Boolean

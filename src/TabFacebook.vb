@@ -74,7 +74,7 @@ Public Class TabFacebook
             Case 0
                 m_obj.ChangeTypeToLikeButton()
             Case 1
-                m_obj.ChangeTypeToRocommendButton()
+                m_obj.ChangeTypeToRecommendButton()
             Case 2
                 m_obj.ChangeTypeToCommentBox()
         End Select

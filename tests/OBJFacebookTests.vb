@@ -94,7 +94,7 @@ Public Class OBJFacebookTests
     <Fact>
     Public Sub ImageNameFollowsShareLayoutAndFrench()
         Dim obj As OBJFacebook = NewElement("fr-FR")
-        obj.ChangeTypeToRocommendButton()
+        obj.ChangeTypeToRecommendButton()
         obj.m_content("recommendbuttonshare") = "0"
         obj.m_content("recommendbuttontype") = OBJFacebook.FacebookLikeButtonTypeBoxCount
         Assert.Equal("facebook_recommend_box_count_fr", obj.GetImageName())
@@ -160,7 +160,7 @@ Public Class OBJFacebookTests
     <Fact>
     Public Sub ScriptFillsAddressOnlyWithoutCustomUrl()
         Dim obj As OBJFacebook = NewElement()
-        obj.ChangeTypeToRocommendButton()
+        obj.ChangeTypeToRecommendButton()
         obj.ChangeRecommendThisPage(False)
         obj.m_content("recommendthisurl") = "http://custom.example"
         Assert.Contains("href=http://custom.example&amp;", Markup(obj))
