@@ -38,7 +38,7 @@ Public Class OBJFacebook
     Public m_orientation As Boolean
 
     Private m_kernel As LMHypKernelWrp10.CLMKernel
-    Public m_netcomclass As SocialPropertyClass
+    Public m_propertyclass As SocialPropertyClass
     Public m_socialobj As String = ""
 
     Public m_ResMan As New System.Resources.ResourceManager("LMFacebook.strings", Me.GetType().Assembly)
@@ -46,7 +46,7 @@ Public Class OBJFacebook
     Public Overrides Sub Init(objet As Object)
         m_privateobjectwrp = objet
         m_objectwrp.GetKernel(m_kernel)
-        m_netcomclass = New SocialPropertyClass(m_objectwrp, Me)
+        m_propertyclass = New SocialPropertyClass(m_objectwrp, Me)
         ' Slots: 1 background colour, 2 border colour, 3 border width, 4 second gradient colour, 5
         ' gradient style (see GetBrush).
         m_displayBox = {"False", "GlobalColor1:80", "GlobalColor2", "0", "GlobalColor1:80", "0"}
@@ -267,14 +267,14 @@ Public Class OBJFacebook
         Dim zRed As Integer
         Dim zBlue As Integer
         Dim zGreen As Integer
-        Dim str_strBorderPas As String = ""
+        Dim strCSSBorder As String = ""
         Dim strCSSBack As String = "background:blue;"
         Dim strCSSSelBack As String = ""
 
         ' A border rule is written only for a positive width. Its colour comes from slot 2.
         If CInt(m_displayBox(3)) > 0 Then
             m_kernel.FindColorInPalette(m_displayBox(2), ambience, zRed, zGreen, zBlue, opaque, -1)
-            str_strBorderPas = "border:solid " & m_displayBox(3) & "px; border-color:rgb( " & zRed & "," & zGreen & "," & zBlue & ") ;"
+            strCSSBorder = "border:solid " & m_displayBox(3) & "px; border-color:rgb( " & zRed & "," & zGreen & "," & zBlue & ") ;"
         End If
 
         ' The background image is rendered from colour slot 1 and referenced by a page-relative
@@ -288,7 +288,7 @@ Public Class OBJFacebook
         ' The base rules are written first, and the id rule below follows them in the stylesheet.
         mResult = MyBase.ExportCSSObject(fio, strCSSObj, strCSSFrame, userid, zindex, visible, x, y, w, h)
 
-        fio.WriteString("#" + userid + " { " + strCSSBack + " padding: 10px; width: " + m_objectwrp.w.ToString() + "px; height:" + m_objectwrp.h.ToString + "px;" + str_strBorderPas + "overflow: hidden; }" & vbCrLf)
+        fio.WriteString("#" + userid + " { " + strCSSBack + " padding: 10px; width: " + m_objectwrp.w.ToString() + "px; height:" + m_objectwrp.h.ToString + "px;" + strCSSBorder + "overflow: hidden; }" & vbCrLf)
 
         ' These rules force the widget's iframe and comment container to fill the element's box.
         fio.WriteString("#" + userid + " iframe { height: 100% !important; width: 100% !important; } " & vbCrLf)
@@ -458,7 +458,7 @@ Public Class OBJFacebook
     End Function
 
     Public Overrides Function GetPropertyClass() As Object
-        Return m_netcomclass
+        Return m_propertyclass
     End Function
 
     Public Overrides Sub ShowTabElement(tab As TabPage)
