@@ -177,8 +177,7 @@ Public Class OBJFacebook
         Return True
     End Function
     Public Overrides Function SetPageMarkerTag() As String
-        Dim c As String = "FACEBOOK {"
-        Return c
+        Return "FACEBOOK {"
     End Function
     Public Overrides Function Save(ByVal fio As KernFileIO.KernFileIO) As Boolean
         ' All settings live in m_content. Anything kept outside it, such as m_displayBox or
@@ -208,8 +207,6 @@ Public Class OBJFacebook
 
         ' Errors while sizing are swallowed, so w and h keep their previous values.
         Try
-            Dim ecart As Integer = 5
-
             ' The border width is stored as text in m_displayBox(3) and converted implicitly here.
             ' A non-numeric value throws and skips the resize.
             m_border = m_displayBox(3)
@@ -261,7 +258,6 @@ Public Class OBJFacebook
 
     Public Overrides Function ExportCSSObject(fio As KernFileIO.KernFileIO, strCSSObj As String, strCSSFrame As String, userid As String, zindex As Integer, visible As Boolean, x As Integer, y As Integer, w As Integer, h As Integer) As Boolean
 
-        Dim mResult As Boolean
         Dim ambience As Double
         Dim opaque As Integer
         Dim zRed As Integer
@@ -269,7 +265,6 @@ Public Class OBJFacebook
         Dim zGreen As Integer
         Dim strCSSBorder As String = ""
         Dim strCSSBack As String = "background:blue;"
-        Dim strCSSSelBack As String = ""
 
         ' A border rule is written only for a positive width. Its colour comes from slot 2.
         If CInt(m_displayBox(3)) > 0 Then
@@ -286,7 +281,7 @@ Public Class OBJFacebook
          & "background-repeat:no-repeat;"
 
         ' The base rules are written first, and the id rule below follows them in the stylesheet.
-        mResult = MyBase.ExportCSSObject(fio, strCSSObj, strCSSFrame, userid, zindex, visible, x, y, w, h)
+        MyBase.ExportCSSObject(fio, strCSSObj, strCSSFrame, userid, zindex, visible, x, y, w, h)
 
         fio.WriteString("#" + userid + " { " + strCSSBack + " padding: 10px; width: " + m_objectwrp.w.ToString() + "px; height:" + m_objectwrp.h.ToString + "px;" + strCSSBorder + "overflow: hidden; }" & vbCrLf)
 
@@ -493,16 +488,12 @@ Public Class OBJFacebook
         UpdateBmp()
     End Sub
     Function ExportDrawToFile(backtrans As Boolean, action As String) As String
-        Dim path As String
         Dim suffix As String = "default"
         Dim col1 As Color = New Color
         Dim col2 As Color = New Color
         Dim br As Brush
         Dim strName As String
-        Dim w As Integer, h As Integer
 
-        w = m_objectwrp.w
-        h = m_objectwrp.h
         If (m_socorder.Count = 0) Then
         Else
 
@@ -538,8 +529,7 @@ Public Class OBJFacebook
             g.Dispose()
             bm.Dispose()
         End If
-        path = strName
-        Return path
+        Return strName
     End Function
 
 
@@ -643,8 +633,6 @@ Public Class OBJFacebook
         Dim opaque As Integer
         Dim backtrans As Boolean
 
-        Dim strName As String = ""
-        Dim action As String
         m_kernel.FindColorInPalette(color, ambience, zRed, zGreen, zBlue, opaque, -1)
 
         transColor = CInt(ambience * 255)
@@ -653,9 +641,7 @@ Public Class OBJFacebook
             backtrans = True
         End If
 
-        action = color
-        strName = ExportDrawToFile(backtrans, action)
-        Return strName
+        Return ExportDrawToFile(backtrans, color)
     End Function
 
     Public Overrides Sub GetDefaultWH(ByRef w As Integer, ByRef h As Integer)
