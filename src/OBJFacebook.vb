@@ -560,47 +560,47 @@ Public Class OBJFacebook
                 p2.Y = fry
                 p1.X = frx
                 p1.Y = fry + frh
-                Dim gradientBrush2 As New System.Drawing.Drawing2D.LinearGradientBrush(p2, p1, col1, col2)
-                gradientBrush2.GammaCorrection = True
+                Dim gradientBrush As New System.Drawing.Drawing2D.LinearGradientBrush(p2, p1, col1, col2)
+                gradientBrush.GammaCorrection = True
 
-                Brush1 = gradientBrush2
+                Brush1 = gradientBrush
             Case 3
                 p2.X = frx
                 p2.Y = fry
                 p1.X = frx + frw
                 p1.Y = fry + frh
-                Dim gradientBrush3 As New System.Drawing.Drawing2D.LinearGradientBrush(p2, p1, col1, col2)
-                gradientBrush3.GammaCorrection = True
+                Dim gradientBrush As New System.Drawing.Drawing2D.LinearGradientBrush(p2, p1, col1, col2)
+                gradientBrush.GammaCorrection = True
 
-                Brush1 = gradientBrush3
+                Brush1 = gradientBrush
             Case 4
                 p2.X = frx
                 p2.Y = fry + frh
                 p1.X = frx + frw
                 p1.Y = fry
-                Dim gradientBrush4 As New System.Drawing.Drawing2D.LinearGradientBrush(p2, p1, col1, col2)
-                gradientBrush4.GammaCorrection = True
+                Dim gradientBrush As New System.Drawing.Drawing2D.LinearGradientBrush(p2, p1, col1, col2)
+                gradientBrush.GammaCorrection = True
 
-                Brush1 = gradientBrush4
+                Brush1 = gradientBrush
             Case 5
                 Path = New Drawing2D.GraphicsPath
                 ' The radius is half the diagonal, so the ellipse covers the corners. For a
                 ' 200x100 frame, rayon = sqrt(10000 + 2500) ≈ 111.8. The translate below (-11.8,
                 ' -61.8) moves the circle's centre onto the frame's centre.
-                rayon = System.Math.Sqrt(CDbl(CDbl(frw * frw) / 4.0 + CDbl(frh * frh) / 4.0))
+                rayon = System.Math.Sqrt(frw * frw / 4.0 + frh * frh / 4.0)
                 Path.AddEllipse(New Rectangle(frx, fry, CInt(2 * rayon), CInt(2 * rayon)))
-                Dim brush7 As New Drawing2D.PathGradientBrush(Path)
-                brush7.CenterColor = col1
-                brush7.SurroundColors = New Color() {col2}
-                pla = brush7.CenterPoint
+                Dim radialBrush As New Drawing2D.PathGradientBrush(Path)
+                radialBrush.CenterColor = col1
+                radialBrush.SurroundColors = New Color() {col2}
+                pla = radialBrush.CenterPoint
                 pla.X = CSng(frx + rayon)
                 pla.Y = CSng(fry + rayon)
-                brush7.CenterPoint = pla
+                radialBrush.CenterPoint = pla
                 pla.X = CSng((frw / 2) - rayon)
                 pla.Y = CSng((frh / 2) - rayon)
-                brush7.TranslateTransform(pla.X, pla.Y)
+                radialBrush.TranslateTransform(pla.X, pla.Y)
 
-                Brush1 = brush7
+                Brush1 = radialBrush
 
         End Select
 
