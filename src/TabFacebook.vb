@@ -5,7 +5,6 @@ Public Class TabFacebook
     Inherits UserControl
 
     Private m_obj As OBJFacebook
-    Private m_objwrp As LMHypKernelWrp10.CLMObject
     Private m_filling As Boolean
 
     Private WithEvents m_type As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList}
@@ -18,7 +17,6 @@ Public Class TabFacebook
 
     Sub New(obj As OBJFacebook, objwrp As LMHypKernelWrp10.CLMObject)
         m_obj = obj
-        m_objwrp = objwrp
         m_type.Items.AddRange({"Like button", "Recommend button", "Comment box"})
         m_layout.Items.AddRange({OBJFacebook.FacebookLikeButtonTypeStandard, OBJFacebook.FacebookLikeButtonTypeBoxCount, OBJFacebook.FacebookLikeButtonTypeButtonCount, OBJFacebook.FacebookLikeButtonTypeButton})
         Dim labels() As String = {"Type", "", "URL", "Layout", "", "", "Comments"}
@@ -55,7 +53,6 @@ Public Class TabFacebook
 
     Sub Reset(obj As OBJFacebook, objwrp As LMHypKernelWrp10.CLMObject)
         m_obj = obj
-        m_objwrp = objwrp
         Init()
     End Sub
 
